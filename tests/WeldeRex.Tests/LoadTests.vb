@@ -20,6 +20,15 @@ Public Class LoadTests
     End Sub
 
     <Fact>
+    Public Sub RegisterListsTheAddinForExcelAndUnregisterRemovesIt()
+        Const Key As String = "HKEY_CURRENT_USER\Software\Microsoft\Office\Excel\Addins\WeldeRex.AddinModule"
+        WeldeRex.AddinModule.AddinRegister(GetType(WeldeRex.AddinModule))
+        Assert.Equal(3, My.Computer.Registry.GetValue(Key, "LoadBehavior", 0))
+        WeldeRex.AddinModule.AddinUnregister(GetType(WeldeRex.AddinModule))
+        Assert.Null(My.Computer.Registry.GetValue(Key, "LoadBehavior", Nothing))
+    End Sub
+
+    <Fact>
     Public Sub Excel12ShowsTheOldMenu()
         Dim Host = NewHost(12)
         Assert.Contains("Backup-Ordner öffnen", Host.Addin.GetCommandBars())
