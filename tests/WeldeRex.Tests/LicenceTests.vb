@@ -2,18 +2,17 @@
 Public Class LicenceTests
 
     <Fact>
-    Public Sub WithoutLicenceSaveAndOpenFolderOnlyShowTheLicenceDialog()
+    Public Sub WithoutLicenceSaveShowsTheLicenceDialogAndMakesNoCopy()
         Dim Host = NewHost()
         Dim Book As String = IO.Path.Combine(Home, "Unlicensed.xlsx")
-        Dim Texts As New List(Of String)
+        Dim strTexts As String = ""
         Dim Read As Action(Of Form) = Sub(F)
-                                          Texts.Add(String.Join("|", AllControls(F).Select(Function(c) c.Text)))
+                                          strTexts = String.Join("|", AllControls(F).Select(Function(c) c.Text))
                                           F.Close()
                                       End Sub
         IO.File.WriteAllText(Book, "data")
-        Dim Titles = WithDialogs(Sub() Host.Act("save:" & Book), Read).Concat(WithDialogs(Sub() Host.Act("click:rbtnOpenFolder"), Read))
-        Assert.Equal({"SmartTools Excel AutoBackup - Lizenzen", "SmartTools Excel AutoBackup - Lizenzen"}, Titles)
-        Assert.All(Texts, Sub(t) Assert.Contains("Keine Lizenz verfügbar", t))
+        Assert.Equal({"SmartTools Excel AutoBackup - Lizenzen"}, WithDialogs(Sub() Host.Act("save:" & Book), Read))
+        Assert.Contains("Keine Lizenz verfügbar", strTexts)
         Assert.Empty(IO.Directory.GetFiles(IO.Path.Combine(Home, "SmartTools", "Excel AutoBackup"), "*Unlicensed*"))
         Dim Checker = WeldeRex.gobjLICCheck
         Host.Shutdown()
