@@ -20,10 +20,9 @@ Imports SmartTools.AutoUpdate
 Public Class AddinModule
     Inherits AddinExpress.MSO.ADXAddinModule
     ''' <summary>
-    ''' Starts True, so until the Save backstage tab has been hidden once, the check in
-    ''' WorkbookBeforeSave treats Excel as being in the backstage view.
+    ''' True while the Save backstage tab is shown, for the check in WorkbookBeforeSave.
     ''' </summary>
-    Dim InBackStage As Boolean = True
+    Dim InBackStage As Boolean = False
     ''' <summary>
     ''' Set around the add-in's own Save and SaveAs calls so BeforeSave returns at once for them and
     ''' does not back up a second time.
@@ -430,6 +429,7 @@ Dlg_REENTER:
         Dim FilenameOnly As String = WeldeRex.FilenameOnly(FullFilename)
         Dim DelWildCardFilename As String
         Dim DelFileName As String
+        Dim OldBackups As IO.FileInfo() = {}
 
         If ExclNormalDot Then
             gobjLogger.Info("Checking: " & FilenameOnly)
@@ -441,8 +441,7 @@ Dlg_REENTER:
             End If
         End If
 
-        ' This runs before the confirmation prompt, so older copies are removed whatever the user
-        ' answers there.
+        ' Older copies are looked up here and deleted only once the new copy has been written.
         If DelPrevBackups Then
             gobjLogger.Info("DelPrevBackups: True...")
             Dim di As New IO.DirectoryInfo(gstrBackupFolder)
@@ -465,10 +464,7 @@ Dlg_REENTER:
             DelWildCardFilename = DelWildCardFilename & IIf(GetApplicationName() = "Word", ".doc*", ".xl*")
 
             gobjLogger.Info("Checking: " & DelWildCardFilename)
-            For Each tmpF As IO.FileInfo In di.GetFiles(DelWildCardFilename)
-                gobjLogger.Info("Deleting: " & tmpF.FullName)
-                System.IO.File.Delete(tmpF.FullName)
-            Next
+            OldBackups = di.GetFiles(DelWildCardFilename)
         End If
 
         If DoDate Then
@@ -542,6 +538,13 @@ Dlg_REENTER:
         Else
             gobjLogger.Info("Copied: " & FullFilename & vbCrLf & _
                             "        " & DelFileName)
+            ' A copy made in the same second has the name of an older one, which it has replaced.
+            For Each tmpF As IO.FileInfo In OldBackups
+                If tmpF.Name <> FilenameOnly Then
+                    gobjLogger.Info("Deleting: " & tmpF.FullName)
+                    System.IO.File.Delete(tmpF.FullName)
+                End If
+            Next
             If DoSound Then
                 My.Computer.Audio.Play(My.Resources.AutoBackup, AudioPlayMode.Background)
             End If

@@ -19,7 +19,6 @@ Public Class Host
         Addin.GetCustomUI()
         Addin.RibbonLoad(Me)
         Addin.OnStartupComplete()
-        Addin.BackstageShow()
         ' The licence checker and the update client start in the background.
         Dim Until As Date = Now.AddSeconds(20)
         Do While (WeldeRex.gobjLICCheck Is Nothing Or WeldeRex.gobjAutoUpdate Is Nothing) And Now < Until
@@ -38,20 +37,22 @@ Public Class Host
         Select Case Verb
             Case "save"
                 Dim Wb As Excel.Workbook = If(Arg = "", App.ActiveWorkbook, App.Workbooks.Find(Function(w) w.FullName = Arg))
-                If Wb Is Nothing Then Wb = Opened(App.Workbooks.Open(Arg))
+                If Wb Is Nothing Then Wb = App.Workbooks.Open(Arg)
                 Wb.Saved = False
                 Wb.Save()
             Case "saveas"
                 App.SaveAsAnswer = Arg
-                If App.ActiveWorkbook Is Nothing Then Opened(App.Workbooks.Add())
+                If App.ActiveWorkbook Is Nothing Then App.Workbooks.Add()
                 App.ActiveWorkbook.SaveAsUI()
                 App.SaveAsAnswer = Nothing
             Case "new"
-                Opened(App.Workbooks.Add())
+                App.Workbooks.Add()
             Case "print"
                 App.ActiveWorkbook.PrintOut()
             Case "activate"
                 App.ActiveWorkbook.Activate()
+            Case "backstage"
+                If Arg = "show" Then Addin.BackstageShow() Else Addin.BackstageHide()
             Case "click"
                 Return Addin.RibbonClick(Arg)
             Case "menu"
@@ -60,12 +61,6 @@ Public Class Host
                 Return False
         End Select
         Return True
-    End Function
-
-    ''' <summary>The start screen (backstage) closes when the first workbook opens.</summary>
-    Private Function Opened(ByVal Wb As Excel.Workbook) As Excel.Workbook
-        If App.Workbooks.Count = 1 Then Addin.BackstageHide()
-        Return Wb
     End Function
 
     Public Sub Shutdown()

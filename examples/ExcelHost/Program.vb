@@ -8,6 +8,7 @@
 '''   new           a new workbook that was never saved
 '''   print         print the active workbook
 '''   activate      activate the active workbook's window
+'''   backstage:show  open the File tab's Save page; "backstage:hide" closes it
 '''   click:ID      click the ribbon control with this Id
 '''   menu:CAPTION  click the command bar button with this caption
 ''' </summary>

@@ -67,7 +67,7 @@ Public Class BackupTests
     End Sub
 
     <Fact>
-    Public Sub DelPrevBackupsDeletesOnlyTheOlderCopiesOfThatWorkbook()
+    Public Sub DelPrevBackupsDeletesOnlyTheOlderCopiesOfThatWorkbookOnceItsCopyIsMade()
         For intMode As Integer = 2 To 4
             Dim strOld As String = {"2020-01-01  00-00-00 - #.xlsx", "# - 2020-01-01  00-00-00.xlsx", "# -00007.xlsx"}(intMode - 2)
             Dim Host = StartHost("DelPrevBackups=1;FilenameAdditions=" & intMode, Olds:={strOld.Replace("#", "Budget"), strOld.Replace("#", "Other")})
@@ -78,6 +78,10 @@ Public Class BackupTests
             Assert.Contains(strOld.Replace("#", "Other"), Backups())
             Assert.DoesNotContain(strOld.Replace("#", "Budget"), Backups())
         Next
+        Dim Host2 = StartHost("DelPrevBackups=1;DoConfirm=1", Olds:={"2020-01-01  00-00-00 - Budget.xlsx"})
+        WithDialogs(Sub() Save(Host2, "Budget.xlsx"), Press("Nein"))
+        Host2.Shutdown()
+        Assert.Equal({"2020-01-01  00-00-00 - Budget.xlsx"}, Backups())
     End Sub
 
     <Fact>
@@ -90,7 +94,7 @@ Public Class BackupTests
     End Sub
 
     <Fact>
-    Public Sub NoCopyWhenInactiveNotUserControlledCancelledOrUnlicensed()
+    Public Sub NoCopyWhenInactiveNotUserControlledCancelledInTheBackstageOrUnlicensed()
         Dim Host = StartHost("IsActive=0")
         Save(Host, "Budget.xlsx")
         Host.Shutdown()
@@ -100,6 +104,8 @@ Public Class BackupTests
         Save(Host, "Budget.xlsx")
         Host.App.UserControl = True
         Host.Act("saveas:")
+        Host.Act("backstage:show")
+        Save(Host, "Budget.xlsx")
         Host.Shutdown()
         Assert.Empty(Backups())
         ' The licence dialog that shows is closed.
