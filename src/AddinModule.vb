@@ -150,12 +150,12 @@ Public Class AddinModule
     End Sub
     Private Sub AddinModule_AddinStartupComplete(sender As Object, e As System.EventArgs) Handles MyBase.AddinStartupComplete
         On Error Resume Next
-        Dim strCurrLang As String = AppDataPath()
+        Dim strSetting As String = AppDataPath()
         Dim strFilePath As String
         Dim strSaveDir As String
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "CurrLang", "0")
-        CurrLang = Val(strCurrLang)
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "CurrLang", "0")
+        CurrLang = Val(strSetting)
 
         Dim MajorVersion As Integer = HostMajorVersion
         ' Lists the ProgID under Office's DoNotDisableAddinList for this host version so Office
@@ -179,27 +179,27 @@ Public Class AddinModule
         CreatePathDirs(strSaveDir)
         gstrBackupFolder = AddSlash(strFilePath)
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "IsActive", "1")
-        IsActive = strCurrLang = "1"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "IsActive", "1")
+        IsActive = strSetting = "1"
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "DoSound", "1")
-        DoSound = strCurrLang = "1"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "DoSound", "1")
+        DoSound = strSetting = "1"
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "DoConfirm", "0")
-        DoConfirm = strCurrLang = "1"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "DoConfirm", "0")
+        DoConfirm = strSetting = "1"
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "ExclNormalDot", "0")
-        ExclNormalDot = strCurrLang = "1"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "ExclNormalDot", "0")
+        ExclNormalDot = strSetting = "1"
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "DelPrevBackups", "0")
-        DelPrevBackups = strCurrLang = "1"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "DelPrevBackups", "0")
+        DelPrevBackups = strSetting = "1"
 
         ' "2" means the date goes in front, "3" means the date goes after the name, "4" means a
         ' running number, and any other value adds nothing.
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "FilenameAdditions", "2")
-        DoDate = strCurrLang = "2" Or strCurrLang = "3"
-        DateInFront = strCurrLang = "2"
-        DoRunNum = strCurrLang = "4"
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "FilenameAdditions", "2")
+        DoDate = strSetting = "2" Or strSetting = "3"
+        DateInFront = strSetting = "2"
+        DoRunNum = strSetting = "4"
 
         UpdateRibbonUI()
         ' The command-bar menu is kept only for host versions up to 12.
@@ -236,16 +236,16 @@ Public Class AddinModule
     End Sub
     Public Sub UpdateRibbonUI()
         On Error Resume Next
-        Dim strCurrLang As String
+        Dim strSetting As String
 
-        strCurrLang = GetSetting("SmartTools", "XlAutoBackup", "SmallIcons", "0")
+        strSetting = GetSetting("SmartTools", "XlAutoBackup", "SmallIcons", "0")
         ' Setting "1" uses regular-size buttons with a one-line caption. The large buttons get a
         ' two-line caption.
-        rbtnOpenFolder.Size = IIf(strCurrLang = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
-        rbtnOnOff.Size = IIf(strCurrLang = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
-        sbtnOptions.Size = IIf(strCurrLang = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
+        rbtnOpenFolder.Size = IIf(strSetting = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
+        rbtnOnOff.Size = IIf(strSetting = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
+        sbtnOptions.Size = IIf(strSetting = "1", ADXRibbonXControlSize.Regular, ADXRibbonXControlSize.Large)
         rbtnOnOff.Glyph = IIf(IsActive, My.Resources.Toggle_ON, My.Resources.Toggle_OFF)
-        If strCurrLang = "0" Then
+        If strSetting = "0" Then
             rbtnOnOff.Caption = IIf(CurrLang = 0, _
                 IIf(IsActive, "Status: Aktiv", "Status: Inaktiv") & vbNewLine & _
                 IIf(IsActive, "Ausschalten", "Einschalten"), _
@@ -332,7 +332,7 @@ Dlg_REENTER:
         On Error Resume Next
         Dim CurrTag As String
         Dim objBackupApp As Excel.Application
-        Dim objFrom As frmAutoBackup
+        Dim frmMain As frmAutoBackup
 
         Call CheckLicenses()
         Call DoEvents()
@@ -340,15 +340,15 @@ Dlg_REENTER:
         Call DoEvents()
 
         objBackupApp = gobjExcel
-        objFrom = New frmAutoBackup()
-        With objFrom
+        frmMain = New frmAutoBackup()
+        With frmMain
             .ShowDialog()
             CurrTag = .Tag
             .Close()
             .Dispose()
         End With
         objBackupApp = Nothing
-        objFrom = Nothing
+        frmMain = Nothing
         Cursor.Current = Cursors.Default
         Call DoEvents()
     End Sub
@@ -428,7 +428,7 @@ Dlg_REENTER:
         Dim FullPath As String = e.HostObject.Path
         Dim FilenameOnly As String = WeldeRex.FilenameOnly(FullFilename)
         Dim DelWildCardFilename As String
-        Dim DelFileName As String
+        Dim BackupFileName As String
         Dim OldBackups As IO.FileInfo() = {}
 
         If ExclNormalDot Then
@@ -483,12 +483,12 @@ Dlg_REENTER:
             FilenameOnly = GetNextNumberName(FilenameOnly, gstrBackupFolder)
         End If
         ' Full path the backup is written to. It is also shown in the confirmation message.
-        DelFileName = WeldeRex.AddSlash(gstrBackupFolder) & FilenameOnly
+        BackupFileName = WeldeRex.AddSlash(gstrBackupFolder) & FilenameOnly
 
         If DoConfirm Then
             CurrInfo = IIf(CurrLang = 0, _
-                "Backup von " & vbCrLf & vbCrLf & FullFilename & vbCrLf & vbCrLf & "anlegen unter" & vbCrLf & vbCrLf & DelFileName, _
-                "Create backup of " & vbCrLf & vbCrLf & FullFilename & vbCrLf & vbCrLf & "as" & vbCrLf & vbCrLf & DelFileName)
+                "Backup von " & vbCrLf & vbCrLf & FullFilename & vbCrLf & vbCrLf & "anlegen unter" & vbCrLf & vbCrLf & BackupFileName, _
+                "Create backup of " & vbCrLf & vbCrLf & FullFilename & vbCrLf & vbCrLf & "as" & vbCrLf & vbCrLf & BackupFileName)
             intRetVal = MsgBoxEx(CurrInfo, _
                  IIf(CurrLang = 0, (New Object() {"Ja", "Nein", "Deaktivieren"}), (New Object() {"Yes", "No", "Deactivate"})), _
                     eIcons.vbQuestion, 0, 0, True, txtTitel, "", "", -1, -1, 0, Nothing, False, False, False)
@@ -519,7 +519,7 @@ Dlg_REENTER:
             objApp = New Excel.Application
             objWbk = objApp.Workbooks.Open(FullFilename, , True)
             If Not objWbk Is Nothing Then
-                objWbk.SaveAs(DelFileName, AddToMru:=False)
+                objWbk.SaveAs(BackupFileName, AddToMru:=False)
                 objWbk.Close(False)
             End If
             objApp.Quit()
@@ -527,17 +527,17 @@ Dlg_REENTER:
             objApp = Nothing
             IsMySaveAs = False
         Else
-            FileCopy(FullFilename, DelFileName)
+            FileCopy(FullFilename, BackupFileName)
         End If
         If Err.Number Then
-            gobjLogger.Error("! Error creating backup: " & Err.Description & vbCrLf & "  " & FullFilename & vbCrLf & "  " & DelFileName)
+            gobjLogger.Error("! Error creating backup: " & Err.Description & vbCrLf & "  " & FullFilename & vbCrLf & "  " & BackupFileName)
             CurrInfo = IIf(CurrLang = 0, "Fehler beim Anlegen des Backups: ", "Error creating backup: ") & _
-                Err.Description & vbCrLf & vbCrLf & FullFilename & vbCrLf & DelFileName
+                Err.Description & vbCrLf & vbCrLf & FullFilename & vbCrLf & BackupFileName
             Beep()
             MsgBox(CurrInfo, MsgBoxStyle.Critical, txtTitel)
         Else
             gobjLogger.Info("Copied: " & FullFilename & vbCrLf & _
-                            "        " & DelFileName)
+                            "        " & BackupFileName)
             ' A copy made in the same second has the name of an older one, which it has replaced.
             For Each tmpF As IO.FileInfo In OldBackups
                 If tmpF.Name <> FilenameOnly Then
