@@ -150,9 +150,8 @@ Public Class AddinModule
     End Sub
     Private Sub AddinModule_AddinStartupComplete(sender As Object, e As System.EventArgs) Handles MyBase.AddinStartupComplete
         On Error Resume Next
-        Dim strSetting As String = AppDataPath()
+        Dim strSetting As String
         Dim strFilePath As String
-        Dim strSaveDir As String
 
         strSetting = GetSetting("SmartTools", "XlAutoBackup", "CurrLang", "0")
         CurrLang = Val(strSetting)
@@ -175,8 +174,7 @@ Public Class AddinModule
             SaveSetting("SmartTools", "XlAutoBackup", "BackupFolder", AddSlash(strFilePath))
         End If
 
-        strSaveDir = SubSlash(strFilePath)
-        CreatePathDirs(strSaveDir)
+        CreatePathDirs(SubSlash(strFilePath))
         gstrBackupFolder = AddSlash(strFilePath)
 
         strSetting = GetSetting("SmartTools", "XlAutoBackup", "IsActive", "1")
@@ -330,8 +328,6 @@ Dlg_REENTER:
 
     Private Sub mbtnRunAddIn_Click(ByVal sender As Object) Handles mbtnRunAddIn.Click
         On Error Resume Next
-        Dim CurrTag As String
-        Dim objBackupApp As Excel.Application
         Dim frmMain As frmAutoBackup
 
         Call CheckLicenses()
@@ -339,15 +335,12 @@ Dlg_REENTER:
         Cursor.Current = Cursors.WaitCursor
         Call DoEvents()
 
-        objBackupApp = gobjExcel
         frmMain = New frmAutoBackup()
         With frmMain
             .ShowDialog()
-            CurrTag = .Tag
             .Close()
             .Dispose()
         End With
-        objBackupApp = Nothing
         frmMain = Nothing
         Cursor.Current = Cursors.Default
         Call DoEvents()
@@ -356,11 +349,10 @@ Dlg_REENTER:
 
     Private Sub mbtnOpenFolder_Click(ByVal sender As Object) Handles mbtnOpenFolder.Click
         On Error Resume Next
-        Dim ReturnValue As Long
         ' A True result from CheckLicenses ends the action, as it does in WorkbookBeforeSave.
         If CheckLicenses() Then Exit Sub
         ' The folder path is quoted so paths with spaces open correctly.
-        ReturnValue = Shell("explorer.exe" & " " & Chr(34) & gstrBackupFolder & Chr(34), AppWinStyle.NormalFocus)
+        Shell("explorer.exe" & " " & Chr(34) & gstrBackupFolder & Chr(34), AppWinStyle.NormalFocus)
     End Sub
 
     Private Sub adxBackstageViewSave_OnShow(ByVal sender As Object, ByVal context As Object) Handles adxBackstageViewSave.OnShow
@@ -425,7 +417,6 @@ Dlg_REENTER:
         End If
 
         Dim FullFilename As String = e.HostObject.FullName
-        Dim FullPath As String = e.HostObject.Path
         Dim FilenameOnly As String = WeldeRex.FilenameOnly(FullFilename)
         Dim DelWildCardFilename As String
         Dim BackupFileName As String
